@@ -16,13 +16,16 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub RefreshRefillsTheListAndKeepsTheChosenDevice()
-        Dim strLog As String = NewLog(1)
+        Dim strLog As String = NewLog(2)
         Using frm As New Form1
             frm.Show()
-            Environment.SetEnvironmentVariable("WINMM_DEVICES", "2")
+            frm.cbMidiOut.SelectedIndex = 1
+            Environment.SetEnvironmentVariable("WINMM_DEVICES", "3")
             frm.btnRefresh.PerformClick()
-            Assert.Equal(2, frm.cbMidiOut.Items.Count)
-            Assert.Equal(0, frm.cbMidiOut.SelectedIndex)
+
+            Assert.Equal(3, frm.cbMidiOut.Items.Count)
+            Assert.Equal(1, frm.cbMidiOut.SelectedIndex)
+            Assert.Equal("Stand-in MIDI Out 2: open", LogLines(strLog).Last)
         End Using
     End Sub
 
