@@ -132,8 +132,7 @@ Public Class Form1
             dlg.Scales = Scales
             If dlg.ShowDialog(Me) = DialogResult.OK Then
                 Scales = dlg.Scales
-                ' Deleting the last scale leaves SelectedScale at 0 with an empty list.
-                If dlg.SelectedScale <> -1 AndAlso dlg.SelectedScale < Scales.Count Then
+                If dlg.SelectedScale <> -1 Then
                     With Scales(dlg.SelectedScale)
                         cfg.Notes = .Notes
                         cfg.Instrument = .Instrument

@@ -100,8 +100,8 @@ Public Class dlgScales
                 ScaleListCopy.RemoveAt(SelectedScale)
                 FillScaleList()
                 ' Moves the selection to the entry before the deleted one. Deleting index 0 keeps
-                ' 0, which now holds the next scale.
-                If SelectedScale > 0 And ScaleListCopy.Count > 0 Then SelectedScale -= 1
+                ' 0, which now holds the next scale; deleting the last scale leaves -1.
+                If SelectedScale > 0 Or ScaleListCopy.Count = 0 Then SelectedScale -= 1
                 ' Setting SelectedIndex to anything but -1 on an empty list box throws.
                 If lstScales.Items.Count > 0 Then
                     lstScales.SelectedIndex = SelectedScale
