@@ -4,7 +4,7 @@ Imports System.Collections.Generic
 Public Class MIDIOut
 
     <StructLayout(LayoutKind.Sequential)> Public Structure MIDIHDR
-        Public strData As String
+        Public strData As IntPtr
         Public nBufferLen As Integer
         Public nBytesRecorded As Integer
         Public nUser As Integer
@@ -35,6 +35,7 @@ Public Class MIDIOut
     Private Const MAXPNAMELEN As Integer = 32
     Private Const MIDIOUTCAPSLEN As Integer = 52
     Private Const NO_DEVICE As Integer = -1
+    Private Const MIDIERR_STILLPLAYING As Integer = 65
     Private Const Msg_No_OutDevs As String = "No MIDI Output Devices available."
 
     ''' <summary>
@@ -113,20 +114,20 @@ Public Class MIDIOut
     End Function
 
     <DllImport("winmm.dll", SetLastError:=True, CharSet:=CharSet.Auto)> _
-    Public Shared Function midiOutPrepareHeader(ByVal hMidiOut As Integer, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As MMSysErrors
+    Public Shared Function midiOutPrepareHeader(ByVal hMidiOut As IntPtr, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As MMSysErrors
     End Function
 
 
     <DllImport("winmm.dll", SetLastError:=True, CharSet:=CharSet.Auto)> _
-    Public Shared Function midiOutUnprepareHeader(ByVal hMidiOut As Integer, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As Integer
+    Public Shared Function midiOutUnprepareHeader(ByVal hMidiOut As IntPtr, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As Integer
     End Function
 
     <DllImport("winmm.dll", SetLastError:=True, CharSet:=CharSet.Auto)> _
-    Public Shared Function midiOutLongMsg(ByVal hMidiOut As Integer, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As Integer
+    Public Shared Function midiOutLongMsg(ByVal hMidiOut As IntPtr, ByRef lpMidiOutHdr As MIDIHDR, ByVal uSize As Integer) As Integer
     End Function
 
     <DllImport("winmm.dll", SetLastError:=True, CharSet:=CharSet.Auto)> _
-    Public Shared Function midiOutMessage(ByVal hMidiOut As Integer, ByVal msg As Integer, ByVal dw1 As Integer, ByVal dw2 As Integer) As Integer
+    Public Shared Function midiOutMessage(ByVal hMidiOut As IntPtr, ByVal msg As Integer, ByVal dw1 As Integer, ByVal dw2 As Integer) As Integer
     End Function
 
     <DllImport("winmm.dll", SetLastError:=True, CharSet:=CharSet.Auto)> _
@@ -156,7 +157,8 @@ Public Class MIDIOut
         ' array and no loop passes.
         nDevs = midiOutGetNumDevs() - 1
         ' Preserve keeps hMidi and Opened in existing slots across a refresh; only OutCaps and
-        ' DevNum are rewritten.
+        ' DevNum are rewritten. An open device whose slot is cut off is closed first.
+        If iActDevice > nDevs Then CloseMIDIOut()
         ReDim Preserve MOutDevs(nDevs)
         cnt = 0
         For i = 0 To nDevs
@@ -181,6 +183,7 @@ Public Class MIDIOut
         ' After the loop i equals the device count, so the array is trimmed only when some devices
         ' were skipped.
         If i > cnt Then
+            If iActDevice > cnt - 1 Then CloseMIDIOut()
             ReDim Preserve MOutDevs(cnt - 1)
         End If
 
@@ -199,10 +202,9 @@ Public Class MIDIOut
         With MOutDevs(nPort)
             ' The callback arguments and flags are all 0, so winmm sends no completion
             ' notifications.
-            midiOutOpen(.hMidi, .DevNum, 0, 0, 0)
-            .Opened = True
+            .Opened = midiOutOpen(.hMidi, .DevNum, 0, 0, 0) = MMSysErrors.NoError
         End With
-        iActDevice = nPort
+        If MOutDevs(nPort).Opened Then iActDevice = nPort
     End Sub
 
     Public Sub CloseMIDIOut()
@@ -227,12 +229,13 @@ Public Class MIDIOut
 
         If iActDevice <> NO_DEVICE Then
             myhdr.nBufferLen = strData.Length
-            myhdr.strData = strData
+            myhdr.strData = Marshal.StringToHGlobalAnsi(strData)
             ' The header must be prepared before midiOutLongMsg and unprepared afterwards, in this
-            ' order.
-            midiOutPrepareHeader(MOutDevs(iActDevice).hMidi, myhdr, Len(myhdr))
-            midiOutLongMsg(MOutDevs(iActDevice).hMidi, myhdr, Len(myhdr))
-            midiOutUnprepareHeader(MOutDevs(iActDevice).hMidi, myhdr, Len(myhdr))
+            ' order; the data stays allocated until winmm has finished sending it.
+            midiOutPrepareHeader(MOutDevs(iActDevice).hMidi, myhdr, Marshal.SizeOf(myhdr))
+            midiOutLongMsg(MOutDevs(iActDevice).hMidi, myhdr, Marshal.SizeOf(myhdr))
+            Do While midiOutUnprepareHeader(MOutDevs(iActDevice).hMidi, myhdr, Marshal.SizeOf(myhdr)) = MIDIERR_STILLPLAYING : Loop
+            Marshal.FreeHGlobal(myhdr.strData)
             RaiseEvent MIDIActivity(True)
         End If
     End Sub

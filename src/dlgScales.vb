@@ -127,10 +127,10 @@ Public Class dlgScales
                     .Notes = Form1.ScaleStrToNotes(PrepareNoteStr(txtNotes.Text), Form1.ScalConvM.ByNames)
                     ' Notes always ends with an upper bound of 7, which is eight entries.
                     If UBound(.Notes) < 7 Then
-                        ReDim .Notes(7)
+                        ReDim Preserve .Notes(7)
                     End If
                     If UBound(.Notes) > 7 Then
-                        ReDim .Notes(7)
+                        ReDim Preserve .Notes(7)
                     End If
                     .Name = txtName.Text
                     .Instrument = cbInstrument.SelectedIndex
@@ -146,10 +146,10 @@ Public Class dlgScales
             With ScaleListCopy.Item(SelectedScale)
                 .Notes = Form1.ScaleStrToNotes(PrepareNoteStr(txtNotes.Text), Form1.ScalConvM.ByNames)
                 If UBound(.Notes) < 7 Then
-                    ReDim .Notes(7)
+                    ReDim Preserve .Notes(7)
                 End If
                 If UBound(.Notes) > 7 Then
-                    ReDim .Notes(7)
+                    ReDim Preserve .Notes(7)
                 End If
             End With
         End If

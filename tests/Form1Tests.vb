@@ -26,6 +26,12 @@ Public Class Form1Tests
             Assert.Equal(3, frm.cbMidiOut.Items.Count)
             Assert.Equal(1, frm.cbMidiOut.SelectedIndex)
             Assert.Equal("Stand-in MIDI Out 2: open", LogLines(strLog).Last)
+
+            Environment.SetEnvironmentVariable("WINMM_DEVICES", "1")
+            frm.btnRefresh.PerformClick()
+            Assert.Equal("Stand-in MIDI Out 2: close", LogLines(strLog).Last)
+            frm.cbMidiOut.SelectedIndex = 0
+            Assert.Equal("Stand-in MIDI Out 1: open", LogLines(strLog).Last)
         End Using
     End Sub
 

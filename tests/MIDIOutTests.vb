@@ -13,8 +13,12 @@ Public Class MIDIOutTests
         midi.SendShortMSG(&H90, 1, 60, 100)
         midi.SendShortMSG(&H90, 0, 128, 100)
         midi.SendShortMSG(&H90, 0, 60, -1)
+        ' The second device is gone before a refresh, so opening it fails.
+        Environment.SetEnvironmentVariable("WINMM_DEVICES", "1")
+        midi.OpenMIDIOut(1)
+        midi.SendShortMSG(&H90, 0, 60, 100)
 
-        Assert.Equal({"Stand-in MIDI Out 1: open", "Stand-in MIDI Out 1: 91 3C 64"}, LogLines(strLog))
+        Assert.Equal({"Stand-in MIDI Out 1: open", "Stand-in MIDI Out 1: 91 3C 64", "Stand-in MIDI Out 1: close"}, LogLines(strLog))
         Assert.Equal(1, nActivity)
     End Sub
 

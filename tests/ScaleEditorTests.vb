@@ -11,7 +11,7 @@ Public Class ScaleEditorTests
                                        dlg.btnAddNew.PerformClick()
                                        Assert.Equal("C4 D4 E4 F4 G4 A4 B4 C5", dlg.txtNotes.Text)
                                        dlg.txtName.Text = "Blues"
-                                       dlg.txtNotes.Text = "c4 eb4 f4  gb4 g4 bb4 c5 db5"
+                                       dlg.txtNotes.Text = "c4 eb4 f4  gb4 g4 bb4 c5 db5 e5"
                                        dlg.cbInstrument.SelectedIndex = 5
                                        dlg.numDuration.Value = 0
                                        dlg.OK_Button.PerformClick()
@@ -38,7 +38,10 @@ Public Class ScaleEditorTests
                                        Assert.Equal("C2 D2 E2 F2 G2 A2 B2 C3", dlg.txtNotes.Text)
                                        Assert.Equal("032 - Acoustic Bass", dlg.cbInstrument.Text)
                                        Assert.Equal(1000, dlg.numDuration.Value)
-                                       dlg.txtNotes.Text = "D2 E2 F#2 G2 A2 B2 C#3 D3"
+                                       dlg.txtNotes.Text = "D2 E2 F#2 G2 A2"
+                                       dlg.lstScales.SelectedIndex = 0
+                                       dlg.lstScales.SelectedIndex = 1
+                                       Assert.Equal("D2 E2 F#2 G2 A2 C-1 C-1 C-1", dlg.txtNotes.Text)
                                        dlg.numDuration.Value = 5
                                        dlg.Cancel_Button.PerformClick()
                                    End Sub)

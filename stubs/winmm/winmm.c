@@ -91,20 +91,20 @@ int midiOutShortMsg(intptr_t h, int msg) {
     return 0;
 }
 
-int midiOutPrepareHeader(int h, MIDIHDR *hdr, int size) {
+int midiOutPrepareHeader(intptr_t h, MIDIHDR *hdr, int size) {
     if (!is_open(h)) return MMSYSERR_INVALHANDLE;
     hdr->flags |= MHDR_PREPARED;
     return 0;
 }
 
-int midiOutUnprepareHeader(int h, MIDIHDR *hdr, int size) {
+int midiOutUnprepareHeader(intptr_t h, MIDIHDR *hdr, int size) {
     if (!is_open(h)) return MMSYSERR_INVALHANDLE;
     hdr->flags &= ~MHDR_PREPARED;
     return 0;
 }
 
 /* Sends nBufferLen bytes, one a character, as Windows does with its ANSI string. */
-int midiOutLongMsg(int h, MIDIHDR *hdr, int size) {
+int midiOutLongMsg(intptr_t h, MIDIHDR *hdr, int size) {
     if (!is_open(h)) return MMSYSERR_INVALHANDLE;
     if (!(hdr->flags & MHDR_PREPARED)) return MIDIERR_UNPREPARED;
     unsigned char *out = malloc(hdr->len + 1);
