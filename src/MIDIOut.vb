@@ -171,7 +171,7 @@ Public Class MIDIOut
                 ret = midiOutGetDevCaps(i, .OutCaps, MIDIOUTCAPSLEN)
                 .DevNum = i
                 If ret = MMSysErrors.NoError Then
-                    DevNameList.Add(.OutCaps.Name.ToString)
+                    DevNameList.Add(.OutCaps.Name)
                     cnt = cnt + 1
                 End If
             End With
@@ -242,13 +242,12 @@ Public Class MIDIOut
 
     Public Sub SendShortMSG(ByVal nType As Integer, ByVal nChannel As Integer, ByVal nData1 As Integer, ByVal nData2 As Integer)
 
-        Dim Retval As Integer
         If iActDevice <> NO_DEVICE Then
             ' Data bytes outside 0..127 drop the whole message without raising MIDIActivity.
             If Not (nData1 < 0 Or nData1 > 127) And Not (nData2 < 0 Or nData2 > 127) Then
                 ' The low byte is type plus channel, then data1, then data2. For example, 0x90 + 0
                 ' + 60*&H100 + 100*&H10000 = &H643C90.
-                Retval = midiOutShortMsg(MOutDevs(iActDevice).hMidi, nType + nChannel + nData1 * &H100 + nData2 * &H10000)
+                midiOutShortMsg(MOutDevs(iActDevice).hMidi, nType + nChannel + nData1 * &H100 + nData2 * &H10000)
                 RaiseEvent MIDIActivity(True)
             End If
         End If
