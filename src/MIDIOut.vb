@@ -49,7 +49,7 @@ Public Class MIDIOut
     Public Enum MMSysErrors As Integer
         NoError = 0
         UnspecError = 1
-        BadDeciveID = 2
+        BadDeviceID = 2
         NotEnabled = 3
         DeviceAlreadyAllocated = 4
         InvalidHandle = 5
@@ -245,7 +245,7 @@ Public Class MIDIOut
         If iActDevice <> NO_DEVICE Then
             ' Data bytes outside 0..127 drop the whole message without raising MIDIActivity.
             If Not (nData1 < 0 Or nData1 > 127) And Not (nData2 < 0 Or nData2 > 127) Then
-                ' The low byte is type plus channel, then data1, then data2. For example, 0x90 + 0
+                ' The low byte is type plus channel, then data1, then data2. For example, &H90 + 0
                 ' + 60*&H100 + 100*&H10000 = &H643C90.
                 midiOutShortMsg(MOutDevs(iActDevice).hMidi, nType + nChannel + nData1 * &H100 + nData2 * &H10000)
                 RaiseEvent MIDIActivity(True)
