@@ -73,7 +73,7 @@ Public Class dlgScales
     ''' Capitalises each word, then turns flats into sharps; e.g. "bb eb" becomes "Bb Eb", then "A#
     ''' D#".
     ''' </summary>
-    Private Function PrepareNoteStr(strText As String)
+    Private Function PrepareNoteStr(strText As String) As String
         Dim strcodes(,) As String = {{"Db", "C#"}, {"Eb", "D#"}, {"Gb", "F#"}, {"Ab", "G#"}, {"Bb", "A#"}}
 
         ' Uppercase first character
